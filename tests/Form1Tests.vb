@@ -1,6 +1,3 @@
-Imports Microsoft.WindowsMobile.Status
-Imports InTheHand.WindowsMobile.Forms
-
 ''' <summary>
 ''' Each test opens Form1 on saved settings of its own, in the HOME the test command gives, and drives it
 ''' through its menus and the stand-in phone.
@@ -18,7 +15,7 @@ Public Class Form1Tests
 
     <TearDown>
     Public Sub CloseForm()
-        ' A closed form's SystemStates would go on answering the phone: let them go, as the form's end does.
+        ' A disposed form's SystemStates would go on answering the phone in later tests: let them go.
         For Each name As String In {"IncomingCall", "OutgoingCall", "EndCall"}
             Member(name).SetValue(form, Nothing)
         Next
