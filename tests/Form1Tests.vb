@@ -59,12 +59,16 @@ Public Class Form1Tests
         Return found
     End Function
 
+    Private Function TickedDelays() As IEnumerable(Of String)
+        Return Item("Menu", "Delay").MenuItems.Cast(Of MenuItem).Where(Function(i) i.Checked).Select(Function(i) i.Text)
+    End Function
+
     <Test>
     Public Sub StartTicksSavedSettingsAndHidesToTray()
         Open(auto:="1", usb:="1", delay:="30000")
         Assert.That(Item("Menu", "Auto Answer").Checked)
         Assert.That(Item("Menu", "USB only").Checked)
-        Assert.That(Item("Menu", "Delay").MenuItems.Cast(Of MenuItem).Where(Function(i) i.Checked).Select(Function(i) i.Text), [Is].EqualTo({"30 sec"}))
+        Assert.That(TickedDelays(), [Is].EqualTo({"30 sec"}))
         Assert.That(TrayIcon().Visible)
         Assert.That(form.Visible, [Is].False)
     End Sub
@@ -87,7 +91,7 @@ Public Class Form1Tests
         Open()
         Item("Menu", "Delay", "60 sec").PerformClick()
         Assert.That(Key().GetValue("Delay"), [Is].EqualTo("60000"))
-        Assert.That(Item("Menu", "Delay").MenuItems.Cast(Of MenuItem).Where(Function(i) i.Checked).Select(Function(i) i.Text), [Is].EqualTo({"60 sec"}))
+        Assert.That(TickedDelays(), [Is].EqualTo({"60 sec"}))
     End Sub
 
     <Test>
