@@ -46,6 +46,12 @@ Public Class Form1
     End Sub
 
     Private Sub CheckCallStatus(ByVal Sender As Object, ByVal Args As Microsoft.WindowsMobile.Status.ChangeEventArgs) Handles IncomingCall.Changed
+        ' Changed is raised both when ringing starts and when it stops; once it stops, an answer
+        ' still pending in Timer1 is dropped.
+        If Not Microsoft.WindowsMobile.Status.SystemState.PhoneIncomingCall Then
+            Timer1.Enabled = False
+            Exit Sub
+        End If
         If MenuItem9.Checked Then
 
             ' With USB only checked, the speaker or auto-answer applies only while cradled or

@@ -38,6 +38,12 @@ Namespace Microsoft.WindowsMobile.Status
             End Get
         End Property
 
+        Public Shared ReadOnly Property PhoneIncomingCall As Boolean
+            Get
+                Return Read(Of Boolean)(SystemProperty.PhoneIncomingCall)
+            End Get
+        End Property
+
         Public Shared ReadOnly Property PhoneCallCalling As Boolean
             Get
                 Return Read(Of Boolean)(SystemProperty.PhoneCallCalling)

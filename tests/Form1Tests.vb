@@ -128,6 +128,9 @@ Public Class Form1Tests
         Assert.That(MobileDevice.SpeakerPhone, [Is].False)
         Pump(Function() MobileDevice.SpeakerPhone)
         Assert.That(MobileDevice.SpeakerPhone)
+        ' The answered call stops ringing: no second press of the Talk key is left pending.
+        SystemState.SetValue(SystemProperty.PhoneIncomingCall, False)
+        Assert.That(DirectCast(Member("Timer1").GetValue(form), Timer).Enabled, [Is].False)
     End Sub
 
     <Test>
