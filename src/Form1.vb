@@ -142,8 +142,10 @@ Public Class Form1
             ElseIf key.GetValue("Delay") = "60000" Then
                 MenuItem8.Checked = True
             End If
+        Catch ex As Exception
+        End Try
 
-
+        Try
             ' Settings are written as the strings "0" and "1"; this loose comparison converts the
             ' string to a number before comparing it with 1.
             If key.GetValue("Auto") = 1 Then
