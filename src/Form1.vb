@@ -201,14 +201,14 @@ Public Class Form1
         Else
             MenuItem3.Checked = True
             key.SetValue("Auto", "1")
-            ' The delay items only write the registry, so a new delay reaches Timer1 here or on
-            ' the next load.
+            ' The delay items set Timer1 as well; this takes the saved delay as on load.
             Timer1.Interval = CInt(key.GetValue("Delay"))
         End If
     End Sub
 
     Private Sub MenuItem5_Click(sender As System.Object, e As System.EventArgs) Handles MenuItem5.Click
         key.SetValue("Delay", "5000")
+        Timer1.Interval = 5000
         MenuItem5.Checked = True
         MenuItem6.Checked = False
         MenuItem7.Checked = False
@@ -217,6 +217,7 @@ Public Class Form1
 
     Private Sub MenuItem6_Click(sender As System.Object, e As System.EventArgs) Handles MenuItem6.Click
         key.SetValue("Delay", "10000")
+        Timer1.Interval = 10000
         MenuItem5.Checked = False
         MenuItem6.Checked = True
         MenuItem7.Checked = False
@@ -225,6 +226,7 @@ Public Class Form1
 
     Private Sub MenuItem7_Click(sender As System.Object, e As System.EventArgs) Handles MenuItem7.Click
         key.SetValue("Delay", "30000")
+        Timer1.Interval = 30000
         MenuItem5.Checked = False
         MenuItem6.Checked = False
         MenuItem7.Checked = True
@@ -233,6 +235,7 @@ Public Class Form1
 
     Private Sub MenuItem8_Click(sender As System.Object, e As System.EventArgs) Handles MenuItem8.Click
         key.SetValue("Delay", "60000")
+        Timer1.Interval = 60000
         MenuItem5.Checked = False
         MenuItem6.Checked = False
         MenuItem7.Checked = False
