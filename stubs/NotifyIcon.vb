@@ -3,6 +3,8 @@
 Namespace OpenNETCF.Windows.Forms
 
     Public Class NotifyIcon
+        Implements IDisposable
+
         Private ReadOnly trayIcon As New Global.System.Windows.Forms.NotifyIcon()
 
         Public Event Click As EventHandler
@@ -28,5 +30,9 @@ Namespace OpenNETCF.Windows.Forms
                 trayIcon.Visible = value
             End Set
         End Property
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            trayIcon.Dispose()
+        End Sub
     End Class
 End Namespace
