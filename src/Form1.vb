@@ -35,7 +35,7 @@ Public Class Form1
     Dim WithEvents EndCall As Microsoft.WindowsMobile.Status.SystemState = New Microsoft.WindowsMobile.Status.SystemState(Microsoft.WindowsMobile.Status.SystemProperty.PhoneCallTalking)
 
     Dim key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("SOFTWARE\SpeakerPhone", True)
-    Dim l As Integer
+    Dim firstActivation As Integer
 
     Private Shared notifyIcon As OpenNETCF.Windows.Forms.NotifyIcon
     Private Sub MenuItem1_Click(sender As System.Object, e As System.EventArgs) Handles MenuItem1.Click
@@ -163,12 +163,12 @@ Public Class Form1
         Catch ex As Exception
         End Try
         ' Marks the first activation after load, so the tray setup in Form1_Activate runs once.
-        l = 1
+        firstActivation = 1
     End Sub
     Private Sub Form1_Activate(sender As System.Object, e As System.EventArgs) Handles MyBase.Activated
 
-        If l = 1 Then
-            l = 0
+        If firstActivation = 1 Then
+            firstActivation = 0
             notifyIcon = New OpenNETCF.Windows.Forms.NotifyIcon()
             If Not notifyIcon.Visible Then
                 ' Opening fails with an exception if the icon is not at this fixed path.
