@@ -89,7 +89,7 @@ Public Class Form1
     End Sub
 
 
-    Private Sub CheckCallStatus1(ByVal Sender As Object, ByVal Args As Microsoft.WindowsMobile.Status.ChangeEventArgs) Handles OutgoingCall.Changed
+    Private Sub CheckOutgoingCallStatus(ByVal Sender As Object, ByVal Args As Microsoft.WindowsMobile.Status.ChangeEventArgs) Handles OutgoingCall.Changed
 
         ' Changed is raised on both start and end of dialing; act only when dialing has just
         ' begun.
