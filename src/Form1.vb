@@ -172,11 +172,11 @@ Public Class Form1
             notifyIcon = New OpenNETCF.Windows.Forms.NotifyIcon()
             If Not notifyIcon.Visible Then
                 ' Opening fails with an exception if the icon is not at this fixed path.
-                Dim tmp As System.IO.FileStream = New System.IO.FileStream("\Storage Card\Program Files\SpeakerPhone\Speakerphone.ico", System.IO.FileMode.Open, System.IO.FileAccess.Read)
+                Dim iconFile As System.IO.FileStream = New System.IO.FileStream("\Storage Card\Program Files\SpeakerPhone\Speakerphone.ico", System.IO.FileMode.Open, System.IO.FileAccess.Read)
                 notifyIcon = New OpenNETCF.Windows.Forms.NotifyIcon()
                 AddHandler notifyIcon.Click, AddressOf notifyIcon_Click
-                notifyIcon.Icon = New System.Drawing.Icon(tmp, 16, 16)
-                tmp.Close()
+                notifyIcon.Icon = New System.Drawing.Icon(iconFile, 16, 16)
+                iconFile.Close()
                 notifyIcon.Visible = True
 
                 Cursor.Current = Cursors.Default
@@ -255,12 +255,12 @@ Public Class Form1
 
     Private Sub MenuItem10_Click(sender As System.Object, e As System.EventArgs) Handles MenuItem10.Click
 
-        Dim tmp As System.IO.FileStream = New System.IO.FileStream("\Storage Card\Program Files\SpeakerPhone\Speakerphone.ico", System.IO.FileMode.Open, System.IO.FileAccess.Read)
+        Dim iconFile As System.IO.FileStream = New System.IO.FileStream("\Storage Card\Program Files\SpeakerPhone\Speakerphone.ico", System.IO.FileMode.Open, System.IO.FileAccess.Read)
         notifyIcon.Dispose()
         notifyIcon = New OpenNETCF.Windows.Forms.NotifyIcon()
         AddHandler notifyIcon.Click, AddressOf notifyIcon_Click
-        notifyIcon.Icon = New System.Drawing.Icon(tmp, 16, 16)
-        tmp.Close()
+        notifyIcon.Icon = New System.Drawing.Icon(iconFile, 16, 16)
+        iconFile.Close()
         notifyIcon.Visible = True
 
         Cursor.Current = Cursors.Default
